@@ -37,7 +37,7 @@ Namespace Global.System.Data.OleDb
                 Dim column As Integer = reader.GetOrdinal(m.Groups(4).Value)
                 reader.rows.RemoveAll(Function(row) Not (TypeOf row(column) Is String AndAlso CStr(row(column)).Trim = m.Groups(5).Value))
             End If
-            If m.Groups(1).Success AndAlso reader.rows.Count > CInt(m.Groups(1).Value) Then reader.rows.RemoveRange(CInt(m.Groups(1).Value), reader.rows.Count - CInt(m.Groups(1).Value))
+            If m.Groups(1).Success Then reader.rows = reader.rows.Take(CInt(m.Groups(1).Value)).ToList
             Return reader
         End Function
     End Class

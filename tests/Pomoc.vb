@@ -63,10 +63,7 @@ Friend Module Pomoc
             Next
             w.Write(CByte(13))
             For Each wiersz In wiersze
-                Dim rekord = " "
-                For Each pole In wiersz.Split("|"c).Zip(opis, Function(v, p) If(p(1) = "N", v.PadLeft(CInt(p(2))), v.PadRight(CInt(p(2)))))
-                    rekord &= pole
-                Next
+                Dim rekord = " " & String.Concat(wiersz.Split("|"c).Zip(opis, Function(v, p) If(p(1) = "N", v.PadLeft(CInt(p(2))), v.PadRight(CInt(p(2))))))
                 w.Write(Text.Encoding.ASCII.GetBytes(rekord))
             Next
         End Using
