@@ -41,7 +41,7 @@ Public Class glowna
         kolor6 = "216;228;248"
         kolor7 = "216;228;248"
         kolor8 = "216;228;248"
-        If IO.File.Exists("parametr.ini") = True Then
+        If IO.File.Exists(Application.StartupPath & "\parametr.ini") = True Then
             sciezka = param.Read("Config", "Sciezka_do_VAT", "")
             ' The trailing backslash lets file names be appended directly. An empty path means the
             ' working directory.
@@ -123,115 +123,124 @@ Public Class glowna
             ' table.
             txt = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & sciezka & ";Extended Properties=dBase IV"
             Dim Con As OleDbConnection = New OleDbConnection(txt)
-            Con.Open()
-            Dim Com As OleDbCommand = New OleDbCommand("select * from `firma` ;", Con)
-            Dim DR As OleDbDataReader = Com.ExecuteReader
-            ' Only the first row of firma is used.
-            DR.Read()
-            Dim firma1 As String = DR.GetValue(DR.GetOrdinal("bmr"))
-            DR.Close()
-            If Len(firma1) > 0 Then
-                ' Characters 1-2 of bmr are the month and 4-5 the year, so "03/17" gives miesiac
-                ' "03" and rok "17". When bmr is empty, both keep their values from the previous
-                ' run.
-                miesiac = Mid(firma1, 1, 2)
-                rok = Mid(firma1, 4, 2)
-                ' Pads the month to the two-digit folder name, so "3" becomes "03".
-                If Len(miesiac) = 1 Then
-                    miesiac = "0" & miesiac
+            Try
+                Con.Open()
+                Dim Com As OleDbCommand = New OleDbCommand("select * from `firma` ;", Con)
+                Dim DR As OleDbDataReader = Com.ExecuteReader
+                ' Only the first row of firma is used.
+                Dim firma1 As String = ""
+                If DR.Read() Then firma1 = Convert.ToString(DR.GetValue(DR.GetOrdinal("bmr")))
+                DR.Close()
+                If Len(firma1) > 0 Then
+                    ' Characters 1-2 of bmr are the month and 4-5 the year, so "03/17" gives miesiac
+                    ' "03" and rok "17". When bmr is empty, both keep their values from the previous
+                    ' run.
+                    miesiac = Mid(firma1, 1, 2)
+                    rok = Mid(firma1, 4, 2)
+                    ' Pads the month to the two-digit folder name, so "3" becomes "03".
+                    If Len(miesiac) = 1 Then
+                        miesiac = "0" & miesiac
+                    End If
                 End If
-            End If
-            ' Each month's stock sits in sciezka\rok\miesiac\as.dbf.
-            If IO.File.Exists(sciezka & rok & "\" & miesiac & "\as.dbf") Then
-                DataGridView1.Rows.Insert(0)
-                DataGridView1.Rows(0).Cells(0).Value = Format(Now, "HH:mm:ss")
-                DataGridView1.Rows(0).Cells(1).Value = "Rozpoczynam eksport kartotek"
-            Else
-                DataGridView1.Rows.Insert(0)
-                DataGridView1.Rows(0).Cells(0).Value = Format(Now, "HH:mm:ss")
-                DataGridView1.Rows(0).Cells(1).Value = "Brak pliku " & Application.StartupPath & "\" & rok & "\" & miesiac & "\as.dbf"
+                ' Each month's stock sits in sciezka\rok\miesiac\as.dbf.
+                If IO.File.Exists(sciezka & rok & "\" & miesiac & "\as.dbf") Then
+                    DataGridView1.Rows.Insert(0)
+                    DataGridView1.Rows(0).Cells(0).Value = Format(Now, "HH:mm:ss")
+                    DataGridView1.Rows(0).Cells(1).Value = "Rozpoczynam eksport kartotek"
+                Else
+                    DataGridView1.Rows.Insert(0)
+                    DataGridView1.Rows(0).Cells(0).Value = Format(Now, "HH:mm:ss")
+                    DataGridView1.Rows(0).Cells(1).Value = "Brak pliku " & Application.StartupPath & "\" & rok & "\" & miesiac & "\as.dbf"
+                    Con.Close()
+                    Exit Function
+                End If
+                If IO.File.Exists(Application.StartupPath & "\belrerel_eksport_2017.csv") Then
+                    IO.File.Delete(Application.StartupPath & "\belrerel_eksport_2017.csv")
+                End If
+                ' With no company name, the file is called "_eksport_2017.csv", which none of the
+                ' uploads below sends.
+                Dim stream As FileStream = New IO.FileStream(Application.StartupPath & "\" & firma_nazwa & "_eksport_2017.csv", FileMode.Create, FileAccess.Write)
+                ' Encoding.Default writes the CSV in the system ANSI code page.
+                Using slownik As StreamWriter = New StreamWriter(stream, Encoding.Default)
+                    slownik.Write("indeks;ilosc;cena;ean;" & vbCrLf)
+
+                    ' An exe name matching no company gives an empty firma_nazwa, and then only the first
+                    ' 10 rows are exported. Only rows whose text column mag equals '1' are read.
+                    Dim Com1 As OleDbCommand = New OleDbCommand("select " & IIf(firma_nazwa = "", " top 10 ", "") & " * from " & Me.sciezka & Me.rok & "\" & Me.miesiac & "\as where mag='1';", Con)
+
+                    Dim DR1 As OleDbDataReader = Com1.ExecuteReader
+                    Dim mag As String
+                    Dim indeks As String
+                    Dim nazwa As String
+                    Dim ilosc As String
+                    Dim cena As String
+                    Dim cena2 As String
+                    Dim ean As String
+                    Dim e As Exception
+                    While DR1.Read
+                        mag = Convert.ToString(DR1.GetValue(DR1.GetOrdinal("mag")))
+                        indeks = Convert.ToString(DR1.GetValue(DR1.GetOrdinal("indeks")))
+                        nazwa = Convert.ToString(DR1.GetValue(DR1.GetOrdinal("nazwa")))
+                        ilosc = Convert.ToString(DR1.GetValue(DR1.GetOrdinal("ilosc")))
+                        cena = Convert.ToString(DR1.GetValue(DR1.GetOrdinal("cena")))
+                        cena2 = Convert.ToString(DR1.GetValue(DR1.GetOrdinal("cena2")))
+                        ean = ""
+                        ' When the table has no kod13 column, GetOrdinal throws IndexOutOfRangeException.
+                        ' The exception is caught, and ean stays empty for that row.
+                        Try
+                            ean = Convert.ToString(DR1.GetValue(DR1.GetOrdinal("kod13")))
+                        Catch ex As Exception
+                            e = ex
+                        End Try
+
+                        If IsNumeric(ilosc) = True Then
+                            ilosc = Format(Convert.ToDouble(ilosc), "0.00")
+                        End If
+                        If IsNumeric(cena) = True Then
+                            cena = Format(Convert.ToDouble(cena), "0.00")
+                        End If
+                        If IsNumeric(cena2) = True Then
+                            cena2 = Format(Convert.ToDouble(cena2), "0.00")
+                        End If
+                        ' For this company the second price column is exported.
+                        If firma_nazwa = "agro" Then
+                            cena = cena2
+                        End If
+                        ' Semicolons are removed from indeks and ean so they cannot shift columns. Every
+                        ' row ends with ";", the same as the header.
+                        slownik.Write(indeks.Replace(";", "") & ";" & ilosc.Replace(",", ".") & ";" & cena.Replace(",", ".") & ";" & ean.Replace(";", "") & ";" & vbCrLf)
+                    End While
+                    ' Closing the writer flushes the CSV before FtpUploadFile reads the file.
+                    slownik.Close()
+                    DR1.Close()
+                End Using
                 Con.Close()
-                Exit Function
-            End If
-            If IO.File.Exists(Application.StartupPath & "\belrerel_eksport_2017.csv") Then
-                IO.File.Delete(Application.StartupPath & "\belrerel_eksport_2017.csv")
-            End If
-            ' With no company name, the file is called "_eksport_2017.csv", which none of the
-            ' uploads below sends.
-            Dim stream As FileStream = New IO.FileStream(Application.StartupPath & "\" & firma_nazwa & "_eksport_2017.csv", FileMode.Create, FileAccess.Write)
-            ' Encoding.Default writes the CSV in the system ANSI code page.
-            Dim slownik As StreamWriter = New StreamWriter(stream, Encoding.Default)
-            slownik.Write("indeks;ilosc;cena;ean;" & vbCrLf)
-
-            ' An exe name matching no company gives an empty firma_nazwa, and then only the first
-            ' 10 rows are exported. Only rows whose text column mag equals '1' are read.
-            Dim Com1 As OleDbCommand = New OleDbCommand("select " & IIf(firma_nazwa = "", " top 10 ", "") & " * from " & Me.sciezka & Me.rok & "\" & Me.miesiac & "\as where mag='1';", Con)
-
-            Dim DR1 As OleDbDataReader = Com1.ExecuteReader
-            Dim mag As String
-            Dim indeks As String
-            Dim nazwa As String
-            Dim ilosc As String
-            Dim cena As String
-            Dim cena2 As String
-            Dim ean As String
-            Dim e As Exception
-            While DR1.Read
-                mag = Convert.ToString(DR1.GetValue(DR1.GetOrdinal("mag")))
-                indeks = Convert.ToString(DR1.GetValue(DR1.GetOrdinal("indeks")))
-                nazwa = Convert.ToString(DR1.GetValue(DR1.GetOrdinal("nazwa")))
-                ilosc = Convert.ToString(DR1.GetValue(DR1.GetOrdinal("ilosc")))
-                cena = Convert.ToString(DR1.GetValue(DR1.GetOrdinal("cena")))
-                cena2 = Convert.ToString(DR1.GetValue(DR1.GetOrdinal("cena2")))
-                ean = ""
-                ' When the table has no kod13 column, GetOrdinal throws IndexOutOfRangeException.
-                ' The exception is caught, and ean stays empty for that row.
-                Try
-                    ean = Convert.ToString(DR1.GetValue(DR1.GetOrdinal("kod13")))
-                Catch ex As Exception
-                    e = ex
-                End Try
-
-                If IsNumeric(ilosc) = True Then
-                    ilosc = Format(Convert.ToDouble(ilosc), "0.00")
-                End If
-                If IsNumeric(cena) = True Then
-                    cena = Format(Convert.ToDouble(cena), "0.00")
-                End If
-                If IsNumeric(cena2) = True Then
-                    cena2 = Format(Convert.ToDouble(cena2), "0.00")
-                End If
-                ' For this company the second price column is exported.
-                If firma_nazwa = "agro" Then
-                    cena = cena2
-                End If
-                ' Semicolons are removed from indeks and ean so they cannot shift columns. Every
-                ' row ends with ";", the same as the header.
-                slownik.Write(indeks.Replace(";", "") & ";" & ilosc.Replace(",", ".") & ";" & cena.Replace(",", ".") & ";" & ean.Replace(";", "") & ";" & vbCrLf)
-            End While
-            ' Closing the writer flushes the CSV before FtpUploadFile reads the file.
-            slownik.Close()
-            DR1.Close()
-            Con.Close()
-            ' The upload target folder depends on further substrings in the exe name.
-            If IO.File.Exists(Application.StartupPath & "\belrerel_eksport_2017.csv") Then
-                If nazwa_exe.Contains("belrerel") Then
-                    If nazwa_exe.Contains("mabelek") Then
-                        FtpUploadFile(Application.StartupPath & "\belrerel_eksport_2017.csv", "ftp://ftp.shop-one.example/8/import/belrerel_eksport_2017.csv", "shop_one_user", "<FTP_PASSWORD>")
-                    Else
-                        If nazwa_exe.Contains("hurt") Then
-                            FtpUploadFile(Application.StartupPath & "\belrerel_eksport_2017.csv", "ftp://ftp.shop-one.example/hurt/import/belrerel_eksport_2017.csv", "shop_one_user", "<FTP_PASSWORD>")
+                ' The upload target folder depends on further substrings in the exe name.
+                If IO.File.Exists(Application.StartupPath & "\belrerel_eksport_2017.csv") Then
+                    If nazwa_exe.Contains("belrerel") Then
+                        If nazwa_exe.Contains("mabelek") Then
+                            FtpUploadFile(Application.StartupPath & "\belrerel_eksport_2017.csv", "ftp://ftp.shop-one.example/8/import/belrerel_eksport_2017.csv", "shop_one_user", "<FTP_PASSWORD>")
                         Else
-                            FtpUploadFile(Application.StartupPath & "\belrerel_eksport_2017.csv", "ftp://ftp.shop-one.example/import/belrerel_eksport_2017.csv", "shop_one_user", "<FTP_PASSWORD>")
+                            If nazwa_exe.Contains("hurt") Then
+                                FtpUploadFile(Application.StartupPath & "\belrerel_eksport_2017.csv", "ftp://ftp.shop-one.example/hurt/import/belrerel_eksport_2017.csv", "shop_one_user", "<FTP_PASSWORD>")
+                            Else
+                                FtpUploadFile(Application.StartupPath & "\belrerel_eksport_2017.csv", "ftp://ftp.shop-one.example/import/belrerel_eksport_2017.csv", "shop_one_user", "<FTP_PASSWORD>")
+                            End If
                         End If
                     End If
                 End If
-            End If
 
-            ' This file is sent whenever it exists in the startup folder, whatever the exe name.
-            If IO.File.Exists(Application.StartupPath & "\agro_eksport_2017.csv") Then
-                FtpUploadFile(Application.StartupPath & "\agro_eksport_2017.csv", "ftp://ftp.shop-two.example/public_html/import/agro_eksport_2017.csv", "shop_two_user", "<FTP_PASSWORD_2>")
-            End If
+                ' This file is sent whenever it exists in the startup folder, whatever the exe name.
+                If IO.File.Exists(Application.StartupPath & "\agro_eksport_2017.csv") Then
+                    FtpUploadFile(Application.StartupPath & "\agro_eksport_2017.csv", "ftp://ftp.shop-two.example/public_html/import/agro_eksport_2017.csv", "shop_two_user", "<FTP_PASSWORD_2>")
+                End If
+            Catch ex As Exception
+                DataGridView1.Rows.Insert(0)
+                DataGridView1.Rows(0).Cells(0).Value = Format(Now, "HH:mm:ss")
+                DataGridView1.Rows(0).Cells(1).Value = ex.Message.ToString
+            Finally
+                Con.Close()
+            End Try
         Else
             DataGridView1.Rows.Insert(0)
             DataGridView1.Rows(0).Cells(0).Value = Format(Now, "HH:mm:ss")

@@ -28,6 +28,13 @@ Public Class EksportTests
             okno.Button2.PerformClick()
             Assert.Equal("Brak pliku firma.dbf", Wpis(okno))
         End Using
+        ' A table without a column the export reads: the error is logged and the CSV is released.
+        Przygotuj("MAG C 1|INDEKS C 15", "1|KR-001")
+        Using okno = Uruchom("belrerel")
+            okno.Button2.PerformClick()
+            Assert.Equal("nazwa", Wpis(okno))
+            File.Open(Path.Combine(Application.StartupPath, "belrerel_eksport_2017.csv"), FileMode.Open, FileAccess.ReadWrite, FileShare.None).Dispose()
+        End Using
     End Sub
 
     <Fact>

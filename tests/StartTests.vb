@@ -15,7 +15,11 @@ Public Class StartTests
         Dim ini = Path.Combine(Application.StartupPath, "parametr.ini")
         File.WriteAllText(ini, "[Config]" & vbCrLf & "Sciezka_do_VAT = /dane/vat" & vbCrLf)
         Try
-            Using okno = Uruchom()
+            ' Started from another working folder, as a shortcut or autostart may do.
+            Directory.SetCurrentDirectory(Path.GetTempPath())
+            Using okno As New glowna
+                okno.Show()
+                Application.DoEvents()
                 Assert.Equal("/dane/vat\", okno.sciezka)
             End Using
         Finally
