@@ -128,15 +128,15 @@ Public Class glowna
                 Dim Com As OleDbCommand = New OleDbCommand("select * from `firma` ;", Con)
                 Dim DR As OleDbDataReader = Com.ExecuteReader
                 ' Only the first row of firma is used.
-                Dim firma1 As String = ""
-                If DR.Read() Then firma1 = Convert.ToString(DR.GetValue(DR.GetOrdinal("bmr")))
+                Dim bmr As String = ""
+                If DR.Read() Then bmr = Convert.ToString(DR.GetValue(DR.GetOrdinal("bmr")))
                 DR.Close()
-                If Len(firma1) > 0 Then
+                If Len(bmr) > 0 Then
                     ' Characters 1-2 of bmr are the month and 4-5 the year, so "03/17" gives miesiac
                     ' "03" and rok "17". When bmr is empty, both keep their values from the previous
                     ' run.
-                    miesiac = Mid(firma1, 1, 2)
-                    rok = Mid(firma1, 4, 2)
+                    miesiac = Mid(bmr, 1, 2)
+                    rok = Mid(bmr, 4, 2)
                     ' Pads the month to the two-digit folder name, so "3" becomes "03".
                     If Len(miesiac) = 1 Then
                         miesiac = "0" & miesiac
@@ -161,8 +161,8 @@ Public Class glowna
                 ' uploads below sends.
                 Dim stream As FileStream = New IO.FileStream(Application.StartupPath & "\" & firma_nazwa & "_eksport_2017.csv", FileMode.Create, FileAccess.Write)
                 ' Encoding.Default writes the CSV in the system ANSI code page.
-                Using slownik As StreamWriter = New StreamWriter(stream, Encoding.Default)
-                    slownik.Write("indeks;ilosc;cena;ean;" & vbCrLf)
+                Using plik_csv As StreamWriter = New StreamWriter(stream, Encoding.Default)
+                    plik_csv.Write("indeks;ilosc;cena;ean;" & vbCrLf)
 
                     ' An exe name matching no company gives an empty firma_nazwa, and then only the first
                     ' 10 rows are exported. Only rows whose text column mag equals '1' are read.
@@ -208,10 +208,10 @@ Public Class glowna
                         End If
                         ' Semicolons are removed from indeks and ean so they cannot shift columns. Every
                         ' row ends with ";", the same as the header.
-                        slownik.Write(indeks.Replace(";", "") & ";" & ilosc.Replace(",", ".") & ";" & cena.Replace(",", ".") & ";" & ean.Replace(";", "") & ";" & vbCrLf)
+                        plik_csv.Write(indeks.Replace(";", "") & ";" & ilosc.Replace(",", ".") & ";" & cena.Replace(",", ".") & ";" & ean.Replace(";", "") & ";" & vbCrLf)
                     End While
                     ' Closing the writer flushes the CSV before FtpUploadFile reads the file.
-                    slownik.Close()
+                    plik_csv.Close()
                     DR1.Close()
                 End Using
                 Con.Close()
