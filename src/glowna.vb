@@ -3,7 +3,6 @@ Imports System.Data
 Imports System.Text
 Imports System.Data.Sql
 Imports System.Security
-Imports Microsoft.Sql
 Imports System.Data.OleDb
 Imports System.IO
 Imports System.Net
@@ -47,7 +46,7 @@ Public Class glowna
             ' working directory.
             If Len(sciezka) > 0 Then sciezka = sciezka & "\"
         End If
-        nazwa_exe = Convert.ToString(Path.GetFileNameWithoutExtension(Application.ExecutablePath)).ToLower
+        nazwa_exe = Path.GetFileNameWithoutExtension(Application.ExecutablePath).ToLower
         If nazwa_exe.Contains("belrerel") Then
             firma_nazwa = "belrerel"
         End If
@@ -176,7 +175,6 @@ Public Class glowna
                     Dim cena As String
                     Dim cena2 As String
                     Dim ean As String
-                    Dim e As Exception
                     While DR1.Read
                         mag = Convert.ToString(DR1.GetValue(DR1.GetOrdinal("mag")))
                         indeks = Convert.ToString(DR1.GetValue(DR1.GetOrdinal("indeks")))
@@ -190,7 +188,6 @@ Public Class glowna
                         Try
                             ean = Convert.ToString(DR1.GetValue(DR1.GetOrdinal("kod13")))
                         Catch ex As Exception
-                            e = ex
                         End Try
 
                         If IsNumeric(ilosc) = True Then
@@ -237,7 +234,7 @@ Public Class glowna
             Catch ex As Exception
                 DataGridView1.Rows.Insert(0)
                 DataGridView1.Rows(0).Cells(0).Value = Format(Now, "HH:mm:ss")
-                DataGridView1.Rows(0).Cells(1).Value = ex.Message.ToString
+                DataGridView1.Rows(0).Cells(1).Value = ex.Message
             Finally
                 Con.Close()
             End Try
@@ -265,7 +262,7 @@ Public Class glowna
         Catch ex As Exception
             DataGridView1.Rows.Insert(0)
             DataGridView1.Rows(0).Cells(0).Value = Format(Now, "HH:mm:ss")
-            DataGridView1.Rows(0).Cells(1).Value = ex.Message.ToString
+            DataGridView1.Rows(0).Cells(1).Value = ex.Message
             Label1.Text = nastepna_wysylka_po_bledzie
         Finally
             ' The catch block always adds a log row, so an unchanged row count means the upload
