@@ -289,22 +289,22 @@ Public Class glowna
     ''' Escapes backslashes and single quotes with a backslash, so O'Neil becomes O\'Neil. The Short
     ''' counter overflows on input longer than 32767 characters.
     ''' </summary>
-    Public Function format_utf(ByVal ccc As Object)
-        Dim _cccs As String = ""
+    Public Function format_utf(ByVal tekst As Object)
+        Dim wynik As String = ""
         Dim con As Short = 0
         Dim temp As String = ""
 
-        For con = 1 To Len(ccc)
-            temp = Mid(ccc, con, 1)
+        For con = 1 To Len(tekst)
+            temp = Mid(tekst, con, 1)
             Select Case temp
                 Case "\"
                     temp = "\\"
                 Case "'"
                     temp = "\'"
             End Select
-            _cccs = _cccs & temp
+            wynik = wynik & temp
         Next
-        Return _cccs
+        Return wynik
     End Function
 
 
@@ -322,10 +322,10 @@ Public Class glowna
     ''' "31.12.2017" gives "12/31/2017".
     ''' </summary>
     Public Function txt_to_date2(ByVal txt As Object)
-        Dim txt_to_date As String
-        txt_to_date = ""
-        txt_to_date = Mid(txt, 4, 2) & "/" & Mid(txt, 1, 2) & "/" & Mid(txt, 7, 4)
-        Return txt_to_date
+        Dim wynik As String
+        wynik = ""
+        wynik = Mid(txt, 4, 2) & "/" & Mid(txt, 1, 2) & "/" & Mid(txt, 7, 4)
+        Return wynik
     End Function 'txt_to_date2
 
 
@@ -445,60 +445,60 @@ Public Class glowna
     ''' Turns commas into dots and drops Chr(160), so "1 234,50" written with a non-breaking space
     ''' becomes "1234.50".
     ''' </summary>
-    Public Function format_liczby(ByVal ccc As Object)
-        Dim _cccs As String = ""
+    Public Function format_liczby(ByVal tekst As Object)
+        Dim wynik As String = ""
         Dim con As Short = 0
         Dim temp As String = ""
 
-        For con = 1 To Len(ccc)
-            temp = Mid(ccc, con, 1)
+        For con = 1 To Len(tekst)
+            temp = Mid(tekst, con, 1)
             Select Case temp
                 Case ","
                     temp = "."
                 Case Chr(160)
                     temp = ""
             End Select
-            _cccs = _cccs & temp
+            wynik = wynik & temp
         Next
-        Return _cccs
+        Return wynik
     End Function
 
 
     ''' <summary>
     ''' "12.50" gives "12,50".
     ''' </summary>
-    Public Function kropka_na_przecinek(ByVal ccc As Object)
-        Dim _cccs As String = ""
+    Public Function kropka_na_przecinek(ByVal tekst As Object)
+        Dim wynik As String = ""
         Dim con As Short = 0
         Dim temp As String = ""
 
-        For con = 1 To Len(ccc)
-            temp = Mid(ccc, con, 1)
+        For con = 1 To Len(tekst)
+            temp = Mid(tekst, con, 1)
             Select Case temp
                 Case "."
                     temp = ","
             End Select
-            _cccs = _cccs & temp
+            wynik = wynik & temp
         Next
-        Return _cccs
+        Return wynik
     End Function
     ''' <summary>
     ''' "12,50" gives "12.50".
     ''' </summary>
-    Public Function przecinek_na_kropka(ByVal ccc As Object)
-        Dim _cccs As String = ""
+    Public Function przecinek_na_kropka(ByVal tekst As Object)
+        Dim wynik As String = ""
         Dim con As Short = 0
         Dim temp As String = ""
 
-        For con = 1 To Len(ccc)
-            temp = Mid(ccc, con, 1)
+        For con = 1 To Len(tekst)
+            temp = Mid(tekst, con, 1)
             Select Case temp
                 Case ","
                     temp = "."
             End Select
-            _cccs = _cccs & temp
+            wynik = wynik & temp
         Next
-        Return _cccs
+        Return wynik
     End Function
 
 End Class
